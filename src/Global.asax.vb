@@ -1,0 +1,72 @@
+Imports System.Web
+Imports System.Web.SessionState
+
+''' <summary>
+''' Application and session event handlers, which ASP.NET finds by their names; none of them does
+''' anything yet.
+''' </summary>
+Public Class [Global]
+    Inherits System.Web.HttpApplication
+
+#Region " Component Designer Generated Code "
+
+    ''' <summary>
+    ''' ASP.NET can create several instances of this class, so a field set here is not shared across
+    ''' requests.
+    ''' </summary>
+    Public Sub New()
+        MyBase.New()
+
+        'This call is required by the Component Designer.
+        InitializeComponent()
+
+    End Sub
+
+    'Required by the Component Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Component Designer
+    'It can be modified using the Component Designer. Do not modify it
+    'using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        components = New System.ComponentModel.Container()
+    End Sub
+
+#End Region
+
+    Sub Application_Start(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires when the application is started
+    End Sub
+
+    Sub Session_Start(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires when the session is started
+    End Sub
+
+    Sub Application_BeginRequest(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires at the beginning of each request
+    End Sub
+
+    Sub Application_AuthenticateRequest(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires upon attempting to authenticate the use
+    End Sub
+
+    ''' <summary>
+    ''' With an empty body, unhandled errors go on to ASP.NET's default error handling.
+    ''' </summary>
+    Sub Application_Error(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires when an error occurs
+    End Sub
+
+    ''' <summary>
+    ''' This only fires when session state is kept in-process.
+    ''' </summary>
+    Sub Session_End(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires when the session ends
+    End Sub
+
+    Sub Application_End(ByVal sender As Object, ByVal e As EventArgs)
+        ' Fires when the application ends
+    End Sub
+
+End Class
