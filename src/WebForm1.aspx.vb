@@ -11,12 +11,12 @@ Public Class WebForm1
 
     'This call is required by the Web Form Designer.
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
+        Dim configurationAppSettings As System.Configuration.AppSettingsReader = New System.Configuration.AppSettingsReader
         Me.SqlConnection1 = New System.Data.SqlClient.SqlConnection
         '
         'SqlConnection1
         '
-        Me.SqlConnection1.ConnectionString = "data source=devbox.example\NETSDK;initial catalog=pubs;integrated security=SSPI;pers" & _
-        "ist security info=True;workstation id=devbox.example;packet size=4096"
+        Me.SqlConnection1.ConnectionString = CType(configurationAppSettings.GetValue("SqlConnection1.ConnectionString", GetType(System.String)), String)
 
     End Sub
 
@@ -48,6 +48,7 @@ Public Class WebForm1
         SqlCommand1.Parameters.Add(New SqlParameter("@AuthorId", AuthorId))
         SqlReader = SqlCommand1.ExecuteReader() 'Use the sqlreader 
         Dim li As ListItem
+        drpTitles.Items.Clear() 'The list keeps its items across postbacks; show only this author's books.
         While SqlReader.Read()
             'We want to create a new item for the dropdownlist drpTitles. We'll put the title id
             'into the value property of the item, but the title in as the text piece of data.

@@ -40,4 +40,19 @@ Public Class PageTests
         Dim html = Await Submit("SystemClass.aspx", "txtSort", "pear apple fig", "butSort", "Sort")
         Assert.Contains("Sorted string: <b>apple fig pear</b>", html)
     End Function
+
+    <Fact>
+    Public Async Function LookUpListsTheAuthorsBooks() As Task
+        Dim html = Await Submit("WebForm1.aspx", "txtFirstName", "Ada", "txtLastName", "Harrow", "butLookUp", "Look up")
+        Assert.Contains("<option value=""BK1001"">Rivers of the North</option>", html)
+        Assert.Contains("<option value=""BK1002"">Salt and Stone</option>", html)
+    End Function
+
+    <Fact>
+    Public Async Function SecondLookUpListsOnlyTheSecondAuthorsBooks() As Task
+        Dim first = Await Submit("WebForm1.aspx", "txtFirstName", "Ada", "txtLastName", "Harrow", "butLookUp", "Look up")
+        Dim html = Await PostBack("WebForm1.aspx", first, "txtFirstName", "Tom", "txtLastName", "Pike", "butLookUp", "Look up")
+        Assert.DoesNotContain("BK1001", html)
+        Assert.Contains("<option value=""BK1003"">The Quiet Harbour</option>", html)
+    End Function
 End Class
