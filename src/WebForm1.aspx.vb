@@ -41,7 +41,7 @@ Public Class WebForm1
         Dim SqlCommand2 As New SqlCommand("", SqlConnection1)
         Dim SqlReader As SqlDataReader
         SqlConnection1.Open()  'Open the connection so we can use it.
-        Dim AuthorId As String = SqlCommand1.ExecuteScalar() 'Use ExecuteScalar to get the Id for the specified author
+        Dim AuthorId As String = SqlCommand1.ExecuteScalar().ToString() 'Use ExecuteScalar to get the Id for the specified author
         SqlCommand1.CommandText = "SELECT * FROM titleauthor WHERE au_id=@AuthorId" 'Find all book title ids, for the authors' id.
         ' Clear the name parameters so that the command carries only @AuthorId.
         SqlCommand1.Parameters.Clear()

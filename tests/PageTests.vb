@@ -49,6 +49,12 @@ Public Class PageTests
     End Function
 
     <Fact>
+    Public Async Function LookUpOfAnUnknownAuthorListsNoBooks() As Task
+        Dim html = Await Submit("WebForm1.aspx", "txtFirstName", "Ada", "txtLastName", "Pike", "butLookUp", "Look up")
+        Assert.Matches("<select name=""drpTitles"" id=""drpTitles"">\s*</select>", html)
+    End Function
+
+    <Fact>
     Public Async Function SecondLookUpListsOnlyTheSecondAuthorsBooks() As Task
         Dim first = Await Submit("WebForm1.aspx", "txtFirstName", "Ada", "txtLastName", "Harrow", "butLookUp", "Look up")
         Dim html = Await PostBack("WebForm1.aspx", first, "txtFirstName", "Tom", "txtLastName", "Pike", "butLookUp", "Look up")
