@@ -31,6 +31,10 @@ Public Class WebForm1
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
     End Sub
 
+    Private Sub Page_Unload(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Unload
+        SqlConnection1.Close() 'Unload runs even when the lookup failed part way, so the connection is not left open.
+    End Sub
+
     Private Sub butLookUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butLookUp.Click
         ' MAX returns a single id even when several authors share the name, and NULL when none
         ' match.
