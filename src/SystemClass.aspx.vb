@@ -34,7 +34,10 @@ Public Class SystemClass
         'in the textbox. If nothing was entered, the radius stays 0.
         Dim Radius As Double
         Dim Area As Double
-        If txtRadius.Text <> "" Then Radius = Convert.ToDouble(txtRadius.Text) 'Convert the text to a double (number)
+        If txtRadius.Text <> "" AndAlso Not Double.TryParse(txtRadius.Text, Radius) Then 'Convert the text to a double (number)
+            litResult.Text = "<h3>Results</h3><p>The radius must be a number."
+            Exit Sub
+        End If
         ' For example, a radius of 2 gives about 12.566.
         Area = Math.PI * Math.Pow(Radius, 2) 'Calculate the area, note: Math.PI and Math.Pow are part of the 'System' Namespace
         ShowResult(Area) 'Display the result by calling the ShowResult sub with a double.

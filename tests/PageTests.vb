@@ -36,6 +36,12 @@ Public Class PageTests
     End Function
 
     <Fact>
+    Public Async Function CalculateTellsARadiusThatIsNoNumber() As Task
+        Dim html = Await Submit("SystemClass.aspx", "txtRadius", "two", "butCalculate", "Calculate area")
+        Assert.Contains("The radius must be a number.", html)
+    End Function
+
+    <Fact>
     Public Async Function SortShowsTheWordsInOrder() As Task
         Dim html = Await Submit("SystemClass.aspx", "txtSort", "pear apple fig", "butSort", "Sort")
         Assert.Contains("Sorted string: <b>apple fig pear</b>", html)
