@@ -38,7 +38,7 @@ Public Class WebForm1
     Private Sub butLookUp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butLookUp.Click
         ' MAX returns a single id even when several authors share the name, and NULL when none
         ' match.
-        Dim SqlCommand1 As New SqlCommand("SELECT MAX(au_id) FROM authors WHERE au_lname=@LastName AND " & "au_fname=@FirstName", SqlConnection1)
+        Dim SqlCommand1 As New SqlCommand("SELECT MAX(au_id) FROM authors WHERE au_lname=@LastName AND au_fname=@FirstName", SqlConnection1)
         ' The name values are sent as parameters, not joined into the SQL text.
         SqlCommand1.Parameters.Add(New SqlParameter("@LastName", txtLastName.Text))
         SqlCommand1.Parameters.Add(New SqlParameter("@FirstName", txtFirstName.Text))
