@@ -25,7 +25,7 @@ Public Class SystemClass
 
     Private Sub butCalculate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles butCalculate.Click
         'In this sub, we want to take the rediues value entered
-        'in the textbox tRadius on the form and use the formula
+        'in the textbox txtRadius on the form and use the formula
         'area = Pi * r^2
         'To find the area of a circle. We want to display the
         'result.
